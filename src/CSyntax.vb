@@ -300,14 +300,14 @@ Public Class CSyntax
                     rtf_font.bForecolor = True
                     ' The value must parse as an Integer ARGB value, or CInt throws. For example,
                     ' "255" gives alpha 0 and blue 255.
-                    rtf_font.ForeColor() = System.Drawing.Color.FromArgb(CInt(t2)) ' umrechnung in Farbe
+                    rtf_font.ForeColor = System.Drawing.Color.FromArgb(CInt(t2)) ' umrechnung in Farbe
 
                     mCOLORS.AddColor(Color.FromArgb(CInt(CLng(t2))))
 
                 Case ResourceStrings.GetString(5138)
 
                     rtf_font.bBackcolor = True
-                    rtf_font.BackColor() = System.Drawing.Color.FromArgb(CInt(t2)) ' umrechnung in Farbe
+                    rtf_font.BackColor = System.Drawing.Color.FromArgb(CInt(t2)) ' umrechnung in Farbe
 
                     mCOLORS.AddColor(Color.FromArgb(CInt(CLng(t2))))
 
