@@ -21,17 +21,18 @@ Public Class CColor
     End Function
 
     ''' <summary>
-    ''' Digits come out blue, green, red: pure red (255, 0, 0) gives "0000FF".
+    ''' Digits come out red, green, blue, as HTML and UBB colours take them: pure red (255, 0, 0)
+    ''' gives "FF0000".
     ''' </summary>
     Function getColorHex(ByRef color As System.Drawing.Color) As String
-        Dim str As String = Hex(b(color))
+        Dim str As String = Hex(r(color))
         ' Pads to two digits, e.g. Hex(5) "5" becomes "05".
         str = getmunberstr(2 - Len(str), "0") & str
         getColorHex = str
         str = Hex(g(color))
         str = getmunberstr(2 - Len(str), "0") & str
         getColorHex += str
-        str = Hex(r(color))
+        str = Hex(b(color))
         str = getmunberstr(2 - Len(str), "0") & str
         getColorHex += str
     End Function

@@ -100,25 +100,29 @@ Public Class CFont
         Return builder
     End Function
 
+    ''' <summary>
+    ''' Closes in the reverse of getHtmlHead's order (background first, strike last), so the tags
+    ''' nest.
+    ''' </summary>
     Public Function getHtmlTail() As String
         Dim builder As String = Nothing
-        If Me.strike Then
-            builder = builder & ResourceStrings.GetString(396)
-        End If
-        If Me.underline Then
-            builder = builder & ResourceStrings.GetString(418)
-        End If
-        If Me.italic Then
-            builder = builder & ResourceStrings.GetString(430)
-        End If
-        If Me.bold Then
-            builder = builder & ResourceStrings.GetString(442)
+        If Me.bBackcolor Then
+            builder = builder & ResourceStrings.GetString(472)
         End If
         If Me.bForecolor Then
             builder = builder & ResourceStrings.GetString(454)
         End If
-        If Me.bBackcolor Then
-            builder = builder & ResourceStrings.GetString(472)
+        If Me.bold Then
+            builder = builder & ResourceStrings.GetString(442)
+        End If
+        If Me.italic Then
+            builder = builder & ResourceStrings.GetString(430)
+        End If
+        If Me.underline Then
+            builder = builder & ResourceStrings.GetString(418)
+        End If
+        If Me.strike Then
+            builder = builder & ResourceStrings.GetString(396)
         End If
         Return builder
     End Function

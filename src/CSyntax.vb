@@ -185,13 +185,6 @@ Public Class CSyntax
 
         Next I
 
-        ' addBoundary reads mCASE_SENSITIVE when it runs. These calls come before the general
-        ' settings below, the only place that sets it. Call order is also lookup priority, because
-        ' checkBoundary uses the first group that contains a word.
-        addBoundary(ResourceStrings.GetString(986), ResourceStrings.GetString(1004), ResourceStrings.GetString(1134))
-        addBoundary(ResourceStrings.GetString(2598), ResourceStrings.GetString(872), ResourceStrings.GetString(2618))
-        addBoundary(ResourceStrings.GetString(2682), ResourceStrings.GetString(1004), ResourceStrings.GetString(2702))
-
         ' general settings
         temp = Split(ResourceStrings.GetString(4472), ResourceStrings.GetString(730))
 
@@ -232,6 +225,13 @@ Public Class CSyntax
             End Select
 
         Next I
+
+        ' addBoundary reads mCASE_SENSITIVE when it runs, so these calls come after the general
+        ' settings above, the only place that sets it. Call order is also lookup priority, because
+        ' checkBoundary uses the first group that contains a word.
+        addBoundary(ResourceStrings.GetString(986), ResourceStrings.GetString(1004), ResourceStrings.GetString(1134))
+        addBoundary(ResourceStrings.GetString(2598), ResourceStrings.GetString(872), ResourceStrings.GetString(2618))
+        addBoundary(ResourceStrings.GetString(2682), ResourceStrings.GetString(1004), ResourceStrings.GetString(2702))
 
     End Sub
 
@@ -371,9 +371,9 @@ Public Class CSyntax
         ReDim arrString(CInt(lLaenge / 4000 + 1))
         For peak = 1 To UBound(arrString)
 
-            ' A chunk runs from peakFull to the first GetString(5404) found at least 4000
-            ' characters later, separator included. So every chunk except the last ends on a
-            ' separator, and no piece passed to colorizeWords spans two chunks.
+            ' A chunk runs from peakFull up to the first GetString(5404) found at least 4000
+            ' characters later, without it: each piece split off below is followed by GetString(5484),
+            ' so a kept separator would add an empty piece. No piece spans two chunks.
             l1 = InStr(CInt(peakFull + 4000), str, ResourceStrings.GetString(5404), CompareMethod.Text)
             If (l1 = 0) Then
                 l1 = lLaenge
@@ -382,7 +382,7 @@ Public Class CSyntax
                 ' loop there.
                 peakFull = -1
             Else
-                arrString(peak) = Mid(str, CInt(peakFull), CInt(l1 - peakFull + 1))
+                arrString(peak) = Mid(str, CInt(peakFull), CInt(l1 - peakFull))
                 peakFull = l1 + 1
             End If
 
@@ -480,9 +480,9 @@ Exit_For:
                         mStringState = 1
                         e = mStringHeadRTF & e
                         checkString = True
-                        ' When the opening word is also the last word, the recursive call closes
-                        ' the string on that same word.
-                        If lastword Then checkString(e, True)
+                        ' When the opening word is also the last word, or holds the closing delimiter
+                        ' after the opening one, the recursive call closes the string on that word.
+                        If lastword Or InStr(Len(mStringHeadRTF) + Len(mSTRING_DELIMITER) + 1, e, mSTRING_DELIMITER, CompareMethod.Binary) > 0 Then checkString(e, True)
                         Exit Select
                     End If
                 End If
@@ -491,7 +491,7 @@ Exit_For:
                         mStringState = 2
                         e = mStringHeadRTF & e
                         checkString = True
-                        If lastword Then checkString(e, True)
+                        If lastword Or InStr(Len(mStringHeadRTF) + Len(mCHAR_DELIMITER) + 1, e, mCHAR_DELIMITER, CompareMethod.Binary) > 0 Then checkString(e, True)
                         Exit Select
                     End If
                 End If
@@ -514,11 +514,11 @@ Exit_For:
                     End If
                 End If
 
-            ' Strings opened by the string or char delimiter close only at the last word of the
-            ' line. Closing delimiters within the line are not checked.
+            ' Strings opened by the string or char delimiter close at the word that holds their
+            ' closing delimiter, or else at the last word of the line.
             Case 1, 2
                 checkString = True
-                If lastword Then
+                If lastword Or InStr(1, e, IIf(mStringState = 1, mSTRING_DELIMITER, mCHAR_DELIMITER), CompareMethod.Binary) > 0 Then
                     e = e & mStringTailRTF
                     mStringState = 0
                 End If

@@ -10,7 +10,7 @@ Public Class CColorTests
     End Sub
 
     <Fact>
-    Public Sub ColorHexWritesBlueGreenRedInTwoDigitsEach()
-        Assert.Equal("FFAB05", New CColor().getColorHex(Color.FromArgb(5, &HAB, 255)))
+    Public Sub ColorHexWritesRedGreenBlueInTwoDigitsEach()
+        Assert.Equal("05ABFF", New CColor().getColorHex(Color.FromArgb(5, &HAB, 255)))
     End Sub
 End Class

@@ -28,16 +28,16 @@ Public Class CFontTests
     End Sub
 
     <Fact>
-    Public Sub HtmlHeadWritesColourHex()
+    Public Sub HtmlHeadWritesColourHexAndTailClosesInReverse()
         Dim font = FontWithAllFlags()
-        Assert.Equal("{234}{254}{264}{274}{284}0000FF{320}{328}FFFFFF{320}", font.getHtmlHead(colors))
-        Assert.Equal("{396}{418}{430}{442}{454}{472}", font.getHtmlTail())
+        Assert.Equal("{234}{254}{264}{274}{284}FF0000{320}{328}FFFFFF{320}", font.getHtmlHead(colors))
+        Assert.Equal("{472}{454}{442}{430}{418}{396}", font.getHtmlTail())
     End Sub
 
     <Fact>
     Public Sub UbbNeverWritesStrikeOrBackground()
         Dim font = FontWithAllFlags()
-        Assert.Equal("{490}0000FF{510}{516}{526}{536}", font.getUBBHead(colors))
+        Assert.Equal("{490}FF0000{510}{516}{526}{536}", font.getUBBHead(colors))
         Assert.Equal("{546}{558}{570}{582}", font.getUBBTail())
     End Sub
 End Class
