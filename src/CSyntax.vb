@@ -82,8 +82,8 @@ Public Class CSyntax
 
     ' highlights the given RichEdit
     Public Sub HighLightRichEdit(ByRef ctrl As RichTextBox)
-        Dim positionSelStart As Long
-        Dim lenghtSelLength As Long
+        Dim selectionStart As Long
+        Dim selectionLength As Long
 
         ' Definitions load once per instance. A second load would append duplicate boundary groups
         ' through addBoundary.
@@ -93,14 +93,14 @@ Public Class CSyntax
 
         ' Assigning Rtf replaces the content and the selection, so the selection is saved first
         ' and restored afterwards.
-        positionSelStart = ctrl.SelectionStart
+        selectionStart = ctrl.SelectionStart
 
-        lenghtSelLength = ctrl.SelectionLength
+        selectionLength = ctrl.SelectionLength
 
         SyntaxColoring(ctrl)
-        ctrl.SelectionStart = positionSelStart
+        ctrl.SelectionStart = selectionStart
 
-        ctrl.SelectionLength = lenghtSelLength
+        ctrl.SelectionLength = selectionLength
 
     End Sub
 
@@ -547,8 +547,8 @@ Exit_For:
     ' colors numbers and words found in the boundaries,
     ' returns true if a boundary word was colored
     Private Function checkBoundary(ByRef e As String) As Boolean
-        Dim sLeft As Boolean, lp As Integer
-        Dim nRight As Boolean
+        Dim found As Boolean, lp As Integer
+        Dim notFound As Boolean
 
         ' check variable type
         If IsNumeric(e) Then
@@ -561,14 +561,14 @@ Exit_For:
             For lp = 1 To mNumBoundaries
                 ' The check must match, to a case sensitive or insensitive
                 If mCASE_SENSITIVE Then
-                    nRight = (InStr(1, mBoundaryWords(lp), ResourceStrings.GetString(5110) & e & ResourceStrings.GetString(5110), CompareMethod.Binary) = 0)
-                    If Not nRight Then sLeft = True
+                    notFound = (InStr(1, mBoundaryWords(lp), ResourceStrings.GetString(5110) & e & ResourceStrings.GetString(5110), CompareMethod.Binary) = 0)
+                    If Not notFound Then found = True
                 Else
-                    nRight = (InStr(1, mBoundaryWords(lp), ResourceStrings.GetString(5110) & UCase(e) & ResourceStrings.GetString(5110), CompareMethod.Binary) = 0)
-                    If Not nRight Then sLeft = True
+                    notFound = (InStr(1, mBoundaryWords(lp), ResourceStrings.GetString(5110) & UCase(e) & ResourceStrings.GetString(5110), CompareMethod.Binary) = 0)
+                    If Not notFound Then found = True
                 End If
                 ' the first found value will be used
-                If sLeft Then
+                If found Then
                     e = mBoundaryStartRTF(lp) & e & mBoundaryEndRTF(lp)
                     ' return true to signal that something has been done
                     checkBoundary = True
@@ -583,80 +583,80 @@ Exit_For:
     ' finds the comment tokens in a word and colors the comments,
     ' calls itself for the rest of the word
     Private Function checkComment(ByRef e As String, ByVal lastword As Boolean, ByVal pos As Integer) As Boolean
-        Dim asw As String
+        Dim token As String
         Dim inComment As Boolean
-        Dim lSerK As Integer, lENDE As Integer
+        Dim tokenPos As Integer, otherPos As Integer
 
         Select Case mCommentState
             Case 0  ' no comment
-                lSerK = 0
-                lENDE = 0
+                tokenPos = 0
+                otherPos = 0
 
-                If Not (mCOMMENT_TOKEN_R = "") Then lSerK = InStr(pos, e, mCOMMENT_TOKEN_R, CompareMethod.Binary)
-                If Not (mCOMMENT_TOKEN = "") Then lENDE = InStr(pos, e, mCOMMENT_TOKEN, CompareMethod.Binary)
-                If (lSerK = 0) And (lENDE = 0) Then
+                If Not (mCOMMENT_TOKEN_R = "") Then tokenPos = InStr(pos, e, mCOMMENT_TOKEN_R, CompareMethod.Binary)
+                If Not (mCOMMENT_TOKEN = "") Then otherPos = InStr(pos, e, mCOMMENT_TOKEN, CompareMethod.Binary)
+                If (tokenPos = 0) And (otherPos = 0) Then
                     GoTo the_end_out
                 End If
                 ' When both tokens occur, the one that appears first is used. For example,
                 ' mCOMMENT_TOKEN_R at 3 and mCOMMENT_TOKEN at 7 selects mCOMMENT_TOKEN_R.
-                If (lENDE = 0) Or (((Not (lSerK = 0))) And (lSerK < lENDE)) Then asw = mCOMMENT_TOKEN_R
+                If (otherPos = 0) Or (((Not (tokenPos = 0))) And (tokenPos < otherPos)) Then token = mCOMMENT_TOKEN_R
 
-                If ((Not (lENDE = 0)) And (lENDE < lSerK)) Or (lSerK = 0) Then asw = mCOMMENT_TOKEN
+                If ((Not (otherPos = 0)) And (otherPos < tokenPos)) Or (tokenPos = 0) Then token = mCOMMENT_TOKEN
 
             Case 1 'start in first comment
-                asw = mCOMMENT_TOKEN_R
+                token = mCOMMENT_TOKEN_R
 
             Case 2 'start in second comment
-                asw = mCOMMENT_TOKEN
+                token = mCOMMENT_TOKEN
 
         End Select
 
         ' search from the position
-        lSerK = InStr(pos, e, asw, CompareMethod.Binary)
+        tokenPos = InStr(pos, e, token, CompareMethod.Binary)
         ' token found, is it part of a URL
         If Not (mUrlStart = "") Then
-            If lSerK > 1 Then
-                lENDE = InStr(pos, e, mUrlStart, CompareMethod.Binary)
+            If tokenPos > 1 Then
+                otherPos = InStr(pos, e, mUrlStart, CompareMethod.Binary)
                 ' The token is skipped only when mUrlStart ends right before it. With a
                 ' 5-character mUrlStart and the token at 12, mUrlStart must start at 7.
-                If Not (lENDE = 0) And (lENDE = (lSerK - Len(mUrlStart))) Then
+                If Not (otherPos = 0) And (otherPos = (tokenPos - Len(mUrlStart))) Then
 
-                    If asw = mCOMMENT_TOKEN_R Then
-                        e = Replace(e, asw, ResourceStrings.GetString(5498), 1, 1, CompareMethod.Binary)
+                    If token = mCOMMENT_TOKEN_R Then
+                        e = Replace(e, token, ResourceStrings.GetString(5498), 1, 1, CompareMethod.Binary)
                     Else
-                        e = Replace(e, asw, ResourceStrings.GetString(5504), 1, 1, CompareMethod.Binary)
+                        e = Replace(e, token, ResourceStrings.GetString(5504), 1, 1, CompareMethod.Binary)
                     End If
                     inComment = True
-                    checkComment(e, lastword, lSerK + 1)
+                    checkComment(e, lastword, tokenPos + 1)
                     GoTo the_end_out
 
                 End If
             End If
         End If
 
-        If Not (lSerK = 0) Then
+        If Not (tokenPos = 0) Then
             inComment = True
-            If asw = mCOMMENT_TOKEN_R Then
+            If token = mCOMMENT_TOKEN_R Then
                 If mCommentState = 0 Then
                     ' Swapping the token for a placeholder stops the recursive call from finding
                     ' the same occurrence again. colorizeWords turns the placeholders back into
                     ' the configured tokens.
-                    e = Replace(e, asw, mCommentHeadRTF & ResourceStrings.GetString(5498), 1, 1, CompareMethod.Binary)
+                    e = Replace(e, token, mCommentHeadRTF & ResourceStrings.GetString(5498), 1, 1, CompareMethod.Binary)
                     mCommentState = 1
                 Else
-                    e = Replace(e, asw, ResourceStrings.GetString(5498) & mCommentTailRTF, 1, 1, CompareMethod.Binary)
+                    e = Replace(e, token, ResourceStrings.GetString(5498) & mCommentTailRTF, 1, 1, CompareMethod.Binary)
                     mCommentState = 0
                 End If
             Else
                 If mCommentState = 0 Then
-                    e = Replace(e, asw, mCommentHeadRTF & ResourceStrings.GetString(5504), 1, 1, CompareMethod.Binary)
+                    e = Replace(e, token, mCommentHeadRTF & ResourceStrings.GetString(5504), 1, 1, CompareMethod.Binary)
                     mCommentState = 2
                 Else
-                    e = Replace(e, asw, ResourceStrings.GetString(5504) & mCommentTailRTF, 1, 1, CompareMethod.Binary)
+                    e = Replace(e, token, ResourceStrings.GetString(5504) & mCommentTailRTF, 1, 1, CompareMethod.Binary)
                     mCommentState = 0
                 End If
             End If
-            checkComment(e, lastword, lSerK)
+            checkComment(e, lastword, tokenPos)
         Else
             ' Without multi-line comments, an open comment closes at the last word of the line.
             If lastword And Not mMULTILINE_COMMENTS And Not (mCommentState = 0) Then
