@@ -201,14 +201,13 @@ Public Class CSyntax
             ' configLine lower-cases its keys instead.
             Select Case UCase(t)
                 Case ResourceStrings.GetString(4766)
-                    t2 = t2
 
                     ' setting start for comments
                 Case ResourceStrings.GetString(4782) : mCOMMENT_TOKEN_R = t2
                 Case ResourceStrings.GetString(4808) : mCOMMENT_TOKEN = t2
 
                 Case ResourceStrings.GetString(4834)
-                    mMULTILINE_COMMENTS = IIf(LCase(t2) = ResourceStrings.GetString(4868), True, False)
+                    mMULTILINE_COMMENTS = (LCase(t2) = ResourceStrings.GetString(4868))
 
                 Case ResourceStrings.GetString(4874) : mSTRING_DELIMITER = t2
                 Case ResourceStrings.GetString(4902) : mCHAR_DELIMITER = t2
@@ -218,7 +217,7 @@ Public Class CSyntax
                 Case ResourceStrings.GetString(5008) : mSTRING_BLOCK2_END = t2
 
                 Case ResourceStrings.GetString(5036)
-                    mCASE_SENSITIVE = IIf(LCase(t2) = ResourceStrings.GetString(4868), True, False)
+                    mCASE_SENSITIVE = (LCase(t2) = ResourceStrings.GetString(4868))
 
                 Case ResourceStrings.GetString(5050) : mUrlStart = t2
 
@@ -250,7 +249,6 @@ Public Class CSyntax
         Dim temp() As String
         Dim t As String
 
-        t = boundaryName
         mNumBoundaries = mNumBoundaries + 1
 
         ReDim Preserve mBoundaryWords(mNumBoundaries)
@@ -260,7 +258,7 @@ Public Class CSyntax
         ReDim Preserve mBoundaryEndRTF(mNumBoundaries)
 
         mBoundaryFonts(mNumBoundaries) = New CFont
-        mBoundaryNames(mNumBoundaries) = t
+        mBoundaryNames(mNumBoundaries) = boundaryName
         mBoundaryWords(mNumBoundaries) = ResourceStrings.GetString(5110)
         temp = Split(fontDef, ResourceStrings.GetString(730))
 
@@ -314,16 +312,16 @@ Public Class CSyntax
                 Case ResourceStrings.GetString(5160)
                     ' Values are lower-cased before comparison, so matching GetString(4868) is
                     ' case-insensitive on the value.
-                    rtf_font.bold = IIf(LCase(t2) = ResourceStrings.GetString(4868), True, False)
+                    rtf_font.bold = (LCase(t2) = ResourceStrings.GetString(4868))
 
                 Case ResourceStrings.GetString(5172)
-                    rtf_font.italic = IIf(LCase(t2) = ResourceStrings.GetString(4868), True, False)
+                    rtf_font.italic = (LCase(t2) = ResourceStrings.GetString(4868))
 
                 Case ResourceStrings.GetString(5188)
-                    rtf_font.underline = IIf(LCase(t2) = ResourceStrings.GetString(4868), True, False)
+                    rtf_font.underline = (LCase(t2) = ResourceStrings.GetString(4868))
 
                 Case ResourceStrings.GetString(5210)
-                    rtf_font.strike = IIf(LCase(t2) = ResourceStrings.GetString(4868), True, False)
+                    rtf_font.strike = (LCase(t2) = ResourceStrings.GetString(4868))
 
             End Select
 
@@ -399,7 +397,7 @@ Public Class CSyntax
             arrString(peak) = Replace(arrString(peak), ResourceStrings.GetString(5468), ResourceStrings.GetString(5474), 1, -1, CompareMethod.Binary)
             arrString(peak) = Replace(arrString(peak), ResourceStrings.GetString(5468), ResourceStrings.GetString(5474), 1, -1, CompareMethod.Binary)
 
-            s = Split(arrString(CInt(peak)), ResourceStrings.GetString(5404), -1, CompareMethod.Binary)
+            s = Split(arrString(peak), ResourceStrings.GetString(5404), -1, CompareMethod.Binary)
 
             For l1 = 0 To UBound(s)
 
@@ -416,12 +414,12 @@ Public Class CSyntax
 
                 arrString(peak) = arrString(peak) & ResourceStrings.GetString(5484)
 
-                sb.Append(arrString(CInt(peak)))
+                sb.Append(arrString(peak))
             Next l1
             If peakFull = -1 Then GoTo Exit_For
             ' Percentage of chunks done, for example chunk 2 of 4 gives 50. It is raised only when
             ' it changes.
-            lNeuePRO = CInt((CDbl(CLng(peak * 100)) / CDbl(UBound(arrString))))
+            lNeuePRO = CInt(peak * 100 / UBound(arrString))
             If Not (lAltePRO = lNeuePRO) Then
                 lAltePRO = lNeuePRO
                 RaiseEvent Progress(lAltePRO)
